@@ -42,6 +42,51 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Archivi/")>  _
+        Public ReadOnly Property PercorsoArchivi() As String
+            Get
+                Return CType(Me("PercorsoArchivi"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Allegati/")>  _
+        Public ReadOnly Property PercorsoFilesAllegati() As String
+            Get
+                Return CType(Me("PercorsoFilesAllegati"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Foto/")>  _
+        Public ReadOnly Property PercorsoFilesFoto() As String
+            Get
+                Return CType(Me("PercorsoFilesFoto"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("ITALIANO")>  _
+        Public ReadOnly Property LinguaUtente() As String
+            Get
+                Return CType(Me("LinguaUtente"),String)
+            End Get
+        End Property
+        
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+        Public ReadOnly Property FileSfondo() As String
+            Get
+                Return CType(Me("FileSfondo"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
