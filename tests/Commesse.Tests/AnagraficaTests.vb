@@ -99,7 +99,7 @@ Public Class AnagraficaTests
     End Sub
 
     <Fact>
-    Public Sub NavigaInOrdineDiCodice()
+    Public Sub NavigaTraLeCommesse()
         Using b As New Banco
             b.ScriviCommesse("1|A|X|2026-01-01|2026-01-01", "2|B|X|2026-01-01|2026-01-01", "3|C|X|2026-01-01|2026-01-01")
             Dim f = b.Apri()
@@ -109,6 +109,25 @@ Public Class AnagraficaTests
                 Visti.Add(Testo(f, "txtDescrizione"))
             Next
             Assert.Equal({"A", "B", "C", "B", "A", "A"}, Visti)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The shown job's hours per schedule, minutes carried into hours, between its dates; with
+    ''' equal dates from 1 January of this year to today.
+    ''' </summary>
+    <Fact>
+    Public Sub TotaliDellaCommessaMostrata()
+        Using b As New Banco
+            b.ScriviCommesse("1|Impianto|Acme|2026-03-01|2026-03-31", $"2|Scavo|Beta|{Now.Year}-01-01|{Now.Year}-01-01")
+            b.ScriviOre("2026-03-10|1|1|1|0|3|90", "2026-03-11|2|1|1|0|1|45", "2026-03-12|2|1|2|1.5|0|0", "2026-04-01|1|1|1|0|9|0",
+                        "2026-03-10|1|3|1|0|7|0", $"{Now.Year}-01-01|1|2|1|0|2|0", $"{Now.Year - 1}-12-31|1|2|1|0|4|0")
+            Dim f = b.Apri()
+            Dim Totali = Function() CType(Banco.Campo(f, "dtTotali"), DataTable).Rows(0)
+            Banco.Esegui(f, "FunzioniToolbar", "PRIMO")
+            Assert.Equal({"6", "15", "1.5"}, {Totali()!Ore_1.ToString, Totali()!Minuti_1.ToString, Totali()!Giorni_2.ToString})
+            Banco.Esegui(f, "FunzioniToolbar", "SUCCESSIVO")
+            Assert.Equal({"2", "0"}, {Totali()!Ore_1.ToString, Totali()!Minuti_1.ToString})
         End Using
     End Sub
 End Class

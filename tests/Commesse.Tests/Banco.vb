@@ -40,6 +40,15 @@ Friend Class Banco
                $"<DataInizio>{v(3)}</DataInizio><DataFine>{v(4)}</DataFine><Note /></Commessa>") & "</Archivio>")
     End Sub
 
+    ''' <summary>
+    ''' Hours written by hand, as "Data|CodiceDipendente|CodiceCommessa|CodiceOrario|Giorni|Ore|Minuti" lines.
+    ''' </summary>
+    Public Sub ScriviOre(ParamArray Ore() As String)
+        Scrivi("Ore.xml", "<Archivio>" & String.Concat(From o In Ore Let v = o.Split("|"c) Select
+               $"<Ora><Data>{v(0)}</Data><CodiceDipendente>{v(1)}</CodiceDipendente><CodiceCommessa>{v(2)}</CodiceCommessa><CodiceOrario>{v(3)}</CodiceOrario>" &
+               $"<Giorni>{v(4)}</Giorni><Ore>{v(5)}</Ore><Minuti>{v(6)}</Minuti></Ora>") & "</Archivio>")
+    End Sub
+
     Public Function Apri(Optional ByVal RicercaDaMenu As Boolean = False) As Anagrafica
         Dim Form As New Anagrafica With {.ConfigurazioniSoftware = Configurazione, .RicercaDaMenu = RicercaDaMenu}
         Form.Show()
