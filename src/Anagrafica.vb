@@ -839,6 +839,7 @@ Public Class Anagrafica
                 GestioneCommesse.dtArchivio.Rows.Remove(RowCommessa)
                 GestioneCommesse.SaveTable()
                 GestioneCommesse.DeleteAllegati(Integer.Parse(txtCodice.Text))
+                cmbCommesseMuovi.DataSource = GestioneCommesse.Load("", False)
                 ConfigurazioniSoftware.AzzeraForm(Me)
                 txtCodice.Text = String.Empty
                 VisualizzaTotali()

@@ -84,7 +84,19 @@ Public Class ConfigurazioniSoftware
     Public Sub Help_Avvia(ByVal Argomento As String)
         Dim Indirizzo As String = New Uri(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Help", CurrentOptions.LinguaUtente & ".html")).AbsoluteUri
         If Argomento.Length > 0 Then Indirizzo &= "#" & Uri.EscapeDataString(Argomento)
-        Process.Start(Indirizzo)
+        ApriFile(Indirizzo)
+    End Sub
+
+    ''' <summary>
+    ''' Opens a file or an address with the system's viewer; on Linux, Mono's shell execute does not
+    ''' reach it, so xdg-open is asked directly.
+    ''' </summary>
+    Friend Shared Sub ApriFile(ByVal Percorso As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", ControlChars.Quote & Percorso & ControlChars.Quote)
+        Else
+            Process.Start(Percorso)
+        End If
     End Sub
 
     ''' <summary>

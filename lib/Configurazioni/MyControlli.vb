@@ -23,10 +23,6 @@ Public Class MyLabel
     Public Property PosizioneRiga As Integer Implements IMyPosizione.PosizioneRiga
     Public Property PosizioneColonna As Integer Implements IMyPosizione.PosizioneColonna
     Public Property IndiceDescrizione As Integer
-
-    Public Sub New()
-        AutoSize = True
-    End Sub
 End Class
 
 Public Class MyButton

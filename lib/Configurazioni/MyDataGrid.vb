@@ -51,7 +51,7 @@ Public Class MyDataGrid
             End With
         ElseIf TypeOf e.Column.DataColumn Is MyDataGridFileOpenColumn Then
             With CType(e.Column.DataColumn, MyDataGridFileOpenColumn)
-                If .MyColFile.Text <> "" Then Process.Start(.FilesPath & .MyColFile.Text)
+                If .MyColFile.Text <> "" Then ConfigurazioniSoftware.ApriFile(.FilesPath & .MyColFile.Text)
             End With
         End If
     End Sub
@@ -82,12 +82,9 @@ End Class
 
 Public Class MyDataGridNumericColumn
     Inherits MyDataGridColumn
-    Private Massimo, Minimo As Double, Decimali As Integer
 
+    ''' <summary>The totals are read-only: only the decimals shape the display.</summary>
     Public Sub Definisci_Limiti(ByVal Massimo As Double, ByVal Minimo As Double, ByVal Decimali As Integer)
-        Me.Massimo = Massimo
-        Me.Minimo = Minimo
-        Me.Decimali = Decimali
         NumberFormat = If(Decimali > 0, "N" & Decimali, "0")
     End Sub
 End Class

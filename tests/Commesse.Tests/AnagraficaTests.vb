@@ -95,6 +95,8 @@ Public Class AnagraficaTests
             Assert.Equal({"2"}, Archivio(b, "Commesse.xml").Rows.Cast(Of DataRow).Select(Function(r) r!Codice.ToString))
             Assert.Equal({"2"}, Archivio(b, "CommesseAllegati.xml").Rows.Cast(Of DataRow).Select(Function(r) r!Commessa.ToString))
             Assert.Equal("", Testo(f, "txtCodice"))
+            Banco.Esegui(f, "FunzioniToolbar", "PRIMO")
+            Assert.Equal("2", Testo(f, "txtCodice"))
         End Using
     End Sub
 
