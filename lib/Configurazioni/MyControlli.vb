@@ -64,7 +64,7 @@ Public Class MyNumericBox
     Public Property PosizioneRiga As Integer Implements IMyPosizione.PosizioneRiga
     Public Property PosizioneColonna As Integer Implements IMyPosizione.PosizioneColonna
     Public Property DataField As String = ""
-    Public Massimo As Double = Double.MaxValue, Minimo As Double = Double.MinValue, Decimali As Integer
+    Friend Massimo As Double = Double.MaxValue, Minimo As Double = Double.MinValue, Decimali As Integer
 
     Public Sub New()
         TextAlign = HorizontalAlignment.Right
