@@ -85,14 +85,21 @@ Friend Class Banco
                                       Orologio.Dispose()
                                       Azione(Dialogo)
                                   End Sub
+        Orologi.Add(Orologio)
         Orologio.Start()
     End Sub
+
+    ' A dialog that may not come (Mono's preview without a printer) leaves its timer: it must not
+    ' answer the next test's dialogs.
+    Private Shared ReadOnly Orologi As New List(Of Timer)
 
     Public Shared Sub RispondiMessaggio(ByVal Risposta As DialogResult)
         Rispondi("MessageBoxForm", Sub(f) f.DialogResult = Risposta)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Orologi.ForEach(Sub(o) o.Dispose())
+        Orologi.Clear()
         For Each f In Application.OpenForms.Cast(Of Form).ToList
             f.Dispose()
         Next

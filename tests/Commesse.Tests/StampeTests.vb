@@ -12,6 +12,8 @@ Public Class StampeTests
             b.ScriviOre("2026-03-10|1|2|1|0|3|135", "2026-03-11|1|3|2|1.5|0|0", "2026-03-11|1|1|1|0|8|0")
             Dim f = b.Apri()
             Dim Righe As List(Of String) = Nothing
+            ' Without a printer Mono's preview says so in a message box.
+            Banco.RispondiMessaggio(DialogResult.OK)
             Banco.Rispondi("ReportConfig_New", Sub(r)
                                                    Righe = CType(r, ReportConfig_New).RigheReport
                                                    r.Close()
