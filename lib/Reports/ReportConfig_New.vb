@@ -30,7 +30,7 @@ Public Class ReportConfig_New
 
         If TipoDiStampa = valTipoDiStampa.StampaDiretta Then
             Documento.Print()
-            Close()
+            DialogResult = DialogResult.OK
             Exit Sub
         End If
 
