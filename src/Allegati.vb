@@ -264,7 +264,9 @@ Public Class Allegati
           ' end with a directory separator.
           gridAllegati_colFileName.Text = FunzioniFiles.File.GetValidName(.FileName) & ".jpg"
           .ScannedImage.Save(ConfigurazioniSoftware.PercorsoFilesAllegati & gridAllegati_colFileName.Text)
+          .ScannedImage.Dispose()
         End If
+        .Dispose()
       End With
       Scan = Nothing
       Me.Visible = True

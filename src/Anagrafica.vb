@@ -792,7 +792,7 @@ Public Class Anagrafica
                     GestioneCommesse.SaveAllegati(Integer.Parse(txtCodice.Text), AllegatiList)
                     bModifica = False
                     With cmbCliente
-                        Dim Indice = .FindString(.Text.Trim)
+                        Dim Indice = .FindStringExact(.Text.Trim)
                         If Indice = -1 Then
                             .Items.Add(.Text.Trim)
                             .AutoCompleteSource = AutoCompleteSource.ListItems
@@ -807,6 +807,10 @@ Public Class Anagrafica
                     ' record.
                     cmbCommesseMuovi.DataSource = GestioneCommesse.Load("", False)
                     cmbCommesseMuovi.Text = txtCodice.Text
+                ElseIf IsDBNull(RowCommessa("Codice")) Then
+                    ' A new job that was not accepted gives back its row and number.
+                    GestioneCommesse.dtArchivio.Rows.Remove(RowCommessa)
+                    txtCodice.Text = String.Empty
                 End If
                 ' The archive table is written on every save attempt, whether or not
                 ' SalvataggioDati succeeded.

@@ -34,6 +34,23 @@ Public Class AnagraficaTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A new job that is not accepted (here its number would pass the limit) leaves the archive as
+    ''' it was, and the next save tries a new job again.
+    ''' </summary>
+    <Fact>
+    Public Sub SalvaNuovaCommessaNonAccettata()
+        Using b As New Banco
+            b.ScriviCommesse("9999999|Impianto|Acme|2026-01-01|2026-01-01")
+            Dim f = b.Apri()
+            CType(Banco.Campo(f, "txtDescrizione"), Control).Text = "Scavo"
+            Banco.RispondiMessaggio(DialogResult.OK)
+            Banco.Esegui(f, "FunzioniToolbar", "SALVA")
+            Assert.Equal({"9999999"}, Archivio(b, "Commesse.xml").Rows.Cast(Of DataRow).Select(Function(r) r!Codice.ToString))
+            Assert.Equal("", Testo(f, "txtCodice"))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub SalvaModifica()
         Using b As New Banco
