@@ -186,17 +186,17 @@ Public Class Stampe
     ''' </summary>
     Private Sub ConfiguraOggetti()
 
-        Dim lnghtCmboLikeLabels As Integer
+        Dim LeftMassimo As Integer
 
         ConfigurazioniSoftware.ConfigurazioneStandardOggetti(Me, Nothing)
 
         cmbOrdinamento.Left = lblOrdinamento.Left + lblOrdinamento.Width + 10 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
-        lnghtCmboLikeLabels = cmbOrdinamento.Left + cmbOrdinamento.Width
+        LeftMassimo = cmbOrdinamento.Left + cmbOrdinamento.Width
 
-        If tvwCommesse.Left + tvwCommesse.Width > lnghtCmboLikeLabels Then lnghtCmboLikeLabels = tvwCommesse.Left + tvwCommesse.Width
+        If tvwCommesse.Left + tvwCommesse.Width > LeftMassimo Then LeftMassimo = tvwCommesse.Left + tvwCommesse.Width
 
         btnAnnulla.Top = cmbOrdinamento.Top + cmbOrdinamento.Height + 20 * ConfigurazioniSoftware.Constants.Screen.Height_FattoreMoltiplicativo
-        btnAnnulla.Left = lnghtCmboLikeLabels - btnAnnulla.Width
+        btnAnnulla.Left = LeftMassimo - btnAnnulla.Width
 
         btnOK.Top = btnAnnulla.Top
         btnOK.Left = btnAnnulla.Left - btnOK.Width - 30 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo
@@ -334,16 +334,16 @@ Public Class Stampe
                         'Giorni
                         For Each TMP As OrariTotaliClass In .Values
 
-                            Dim OreVBaseClass As OrarioConfigurazioneClass = OC.GetOrarioConfigura_ByID(TMP.CodiceOrario)
+                            Dim CurrentOrario As OrarioConfigurazioneClass = OC.GetOrarioConfigura_ByID(TMP.CodiceOrario)
                             ' A time type that defines days shows its day count followed by text
                             ' 318. Otherwise it shows hours and minutes, with whole hours carried
                             ' out of Minuti. For example, Ore 3 and Minuti 135 give 3+2=5, then
                             ' text 317, then 135-120=15. Time types with no days, hours or minutes
                             ' leave the cell empty, and the report suppresses that field.
-                            If OreVBaseClass.HasGiorniDefinition AndAlso TMP.Giorni > 0 Then
-                                MyRowData("O" & TMP.CodiceOrario.ToString) = OreVBaseClass.Descrizione & ": " & CStr(TMP.Giorni) & " " & ConfigurazioniSoftware.DescrizioniInLingua(318)
+                            If CurrentOrario.HasGiorniDefinition AndAlso TMP.Giorni > 0 Then
+                                MyRowData("O" & TMP.CodiceOrario.ToString) = CurrentOrario.Descrizione & ": " & CStr(TMP.Giorni) & " " & ConfigurazioniSoftware.DescrizioniInLingua(318)
                             ElseIf TMP.Ore > 0 OrElse TMP.Minuti > 0 Then
-                                MyRowData("O" & TMP.CodiceOrario.ToString) = OreVBaseClass.Descrizione & ": " _
+                                MyRowData("O" & TMP.CodiceOrario.ToString) = CurrentOrario.Descrizione & ": " _
                                         & CStr(CDec(TMP.Ore) + Decimal.Truncate(TMP.Minuti / 60)) & ConfigurazioniSoftware.DescrizioniInLingua(317) _
                                         & CStr(CDec(TMP.Minuti) - (Decimal.Truncate(TMP.Minuti / 60) * 60))
                             End If
