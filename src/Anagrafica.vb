@@ -512,13 +512,13 @@ Public Class Anagrafica
         ' Column width shrinks as schedules grow: more than 10 gives 20, 9 or 10 gives 35, 6 to 8
         ' gives 40, and up to 5 keeps 60, all before screen scaling.
         Dim ListOrari = GestioneOrariConfigurazione.Load("", False)
-        Dim Width As Integer = 60
+        Dim LarghezzaColonna As Integer = 60
         If ListOrari.Count > 10 Then
-            Width = 20
+            LarghezzaColonna = 20
         ElseIf ListOrari.Count > 8 Then
-            Width = 35
+            LarghezzaColonna = 35
         ElseIf ListOrari.Count > 5 Then
-            Width = 40
+            LarghezzaColonna = 40
         End If
         '#####
         Dim iSplitCounter As Integer = 0
@@ -550,7 +550,7 @@ Public Class Anagrafica
                     .DataField = "Giorni_" & CodiceColonna
                     .Definisci_Limiti(1, 0, 2)
                     ' The days column is twice the width of an hours or minutes column.
-                    .Width = CInt(Width * 2 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
+                    .Width = CInt(LarghezzaColonna * 2 * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
                     ' Schedule N in list order goes to split N, created at the end of this loop
                     ' pass by InsertHorizontalSplit, and every column is Locked so the totals
                     ' cannot be edited.
@@ -568,7 +568,7 @@ Public Class Anagrafica
                     .IndiceDescrizione = 701
                     .DataField = "Ore_" & CodiceColonna
                     .Definisci_Limiti(24, 0, 0)
-                    .Width = CInt(Width * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
+                    .Width = CInt(LarghezzaColonna * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
                     .Split = iSplitCounter + 1
                     .Locked = True
                 Else
@@ -583,7 +583,7 @@ Public Class Anagrafica
                     .IndiceDescrizione = 702
                     .DataField = "Minuti_" & CodiceColonna
                     .Definisci_Limiti(59, 0, 0)
-                    .Width = CInt(Width * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
+                    .Width = CInt(LarghezzaColonna * ConfigurazioniSoftware.Constants.Screen.Width_FattoreMoltiplicativo)
                     .Split = iSplitCounter + 1
                     .Locked = True
                 Else
