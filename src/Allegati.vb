@@ -207,8 +207,7 @@ Public Class Allegati
   End Sub
 
   Private Sub tlbStandard_ButtonClick(ByVal sender As Object, ByVal e As ToolBarButtonClickEventArgs) Handles tlbStandard.ButtonClick
-    Dim ctlSender As String = e.Button.Tag.ToString
-    Select Case ctlSender
+    Select Case e.Button.Tag.ToString
       Case "HELP"
         If ConfigurazioniSoftware.CurrentOptions.LinguaUtente = "ITALIANO" Then
           ConfigurazioniSoftware.Help_Avvia("")

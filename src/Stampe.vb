@@ -165,7 +165,7 @@ Public Class Stampe
 
     Private Sub Stampe_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
         ' Enter behaves like Tab and moves focus to the next control.
-        If e.KeyChar = CChar(Chr(13)) Then
+        If e.KeyChar = ControlChars.Cr Then
             SendKeys.Send(vbTab)
         End If
     End Sub
@@ -243,7 +243,7 @@ Public Class Stampe
         Next
 
         Dim CamposToReport As New List(Of clsCampoReport)
-        Dim TmpCampo As New clsCampoReport
+        Dim TmpCampo As clsCampoReport
 
         Dim CampoTmp As clsCampoReport
         Dim CFG As ReportConfig_New
